@@ -33,6 +33,7 @@ Partial Class frmMain
     Friend WithEvents mnuUnitDist As System.Windows.Forms.MenuItem
     Friend WithEvents mnuDistMetric As System.Windows.Forms.MenuItem
     Friend WithEvents mnuDistImperial As System.Windows.Forms.MenuItem
+    Friend WithEvents mnuGoogle As System.Windows.Forms.MenuItem
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
         Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(frmMain))
@@ -48,6 +49,7 @@ Partial Class frmMain
         Me.mnuUnitDist = New System.Windows.Forms.MenuItem
         Me.mnuDistMetric = New System.Windows.Forms.MenuItem
         Me.mnuDistImperial = New System.Windows.Forms.MenuItem
+        Me.mnuGoogle = New System.Windows.Forms.MenuItem
         Me.senseListCtrl = New StedySoft.SenseSDK.SenseListControl
         Me.SuspendLayout()
         '
@@ -64,6 +66,7 @@ Partial Class frmMain
         '
         Me.mnuMenu.MenuItems.Add(Me.mnuUnitSpeed)
         Me.mnuMenu.MenuItems.Add(Me.mnuUnitDist)
+        Me.mnuMenu.MenuItems.Add(Me.mnuGoogle)
         Me.mnuMenu.Text = "Menu"
         '
         'mnuUnitSpeed
@@ -108,6 +111,10 @@ Partial Class frmMain
         'mnuDistImperial
         '
         Me.mnuDistImperial.Text = "Imperial"
+        '
+        'mnuGoogle
+        '
+        Me.mnuGoogle.Text = "Show in Google Maps"
         '
         'senseListCtrl
         '

@@ -88,6 +88,7 @@ Public Class frmMain
         AddHandler mnuFts.Click, AddressOf mnuUnitSpeed_Click
         AddHandler mnuDistMetric.Click, AddressOf mnuUnitDist_Click
         AddHandler mnuDistImperial.Click, AddressOf mnuUnitDist_Click
+        AddHandler mnuGoogle.Click, AddressOf mnuGoogle_Click
     End Sub
 
     Private Sub OpenLogbook()

@@ -186,8 +186,29 @@ Namespace Converter
             Dim Dir As Direction
         End Structure
 
+        ''' <summary>
+        ''' Splits d°m's"H, the form that WG84ToDouble reads, into its parts. Input that does not
+        ''' parse gives 0°0'0"N.
+        ''' </summary>
         Public Shared Function GetDMS(ByVal Coord As String) As Coordinate
             Dim dmsCoordinate As New Coordinate
+            Dim nfi As System.Globalization.NumberFormatInfo = System.Globalization.NumberFormatInfo.CurrentInfo
+
+            Try
+                Coord = Replace(Replace(Coord, ".", nfi.NumberDecimalSeparator), ",", nfi.NumberDecimalSeparator)
+                Dim CharPositionGrad As Integer = InStr(1, Coord, "°")
+                Dim CharPositionMin As Integer = InStr(1, Coord, "'")
+                Dim CharPositionSec As Integer = InStr(1, Coord, """")
+
+                dmsCoordinate.Deg = Double.Parse(Mid(Coord, 1, CharPositionGrad - 1))
+                dmsCoordinate.Min = Double.Parse(Mid(Coord, CharPositionGrad + 1, CharPositionMin - CharPositionGrad - 1))
+                dmsCoordinate.Sec = Double.Parse(Mid(Coord, CharPositionMin + 1, CharPositionSec - CharPositionMin - 1))
+                dmsCoordinate.Dir = System.Enum.Parse(GetType(Direction), Right(Coord, 1), True)
+            Catch ex As Exception
+                Return New Coordinate
+            End Try
+
+            Return dmsCoordinate
         End Function
 
         Public Shared Function GetDM() As Coordinate
@@ -235,7 +256,7 @@ Namespace Converter
         Public Shared Function ShowInGoogleMaps(ByVal Lat As Double, ByVal Lon As Double) As Boolean
             Dim objProcess As New Process
             Dim strFileName As String
-            strFileName = Tools.File.GetSpecialFolder(CSIDL.CSIDL_PROGRAM_FILES) & "\GoogleMaps\GoogleMaps.exe"
+            strFileName = Tools.File.GetSpecialFolder(Tools.File.CSIDL_PROGRAM_FILES) & "\GoogleMaps\GoogleMaps.exe"
 
             If Not System.IO.File.Exists(strFileName) Then Return False
 
