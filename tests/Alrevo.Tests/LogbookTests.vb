@@ -76,8 +76,9 @@ Public Class LogbookTests
         End Using
         Dim after As DataTable = Rows(logbook)
         For i As Integer = 0 To 3
-            Dim changed As String() = before.Columns.Cast(Of DataColumn).Where(Function(c) Not Equals(before.Rows(i)(c.ColumnName), after.Rows(i)(c.ColumnName))).Select(Function(c) c.ColumnName).ToArray()
-            Assert.Equal(If(i = 2, {"Lat", "Lon", "Updated"}, New String() {}), changed)
+            Dim row As Integer = i
+            Dim changed As String() = before.Columns.Cast(Of DataColumn).Where(Function(c) Not Equals(before.Rows(row)(c.ColumnName), after.Rows(row)(c.ColumnName))).Select(Function(c) c.ColumnName).ToArray()
+            Assert.Equal(If(row = 2, {"Lat", "Lon", "Updated"}, New String() {}), changed)
         Next
         Assert.Equal("27°30'0""N", after.Rows(2)("Lat"))
         Assert.Equal("34°15'0""E", after.Rows(2)("Lon"))
