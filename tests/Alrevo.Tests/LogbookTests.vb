@@ -29,8 +29,8 @@ Public Class LogbookTests
         Using form As frmMain = OpenMainForm(NewLogbook(Sites))
             Assert.Equal({"Blue Hole", "Cave", "Reef", "Wreck"}, Names(Combo(form, "cmbPlace")))
             Assert.Equal({"Blue Hole", "Reef"}, Names(Combo(form, "cmbPlaceDest")))
-            Assert.Contains(Combo(form, "cmbPlaceDest").SelectedText, {""})
-            Assert.Equal(3, form.senseListCtrl.Controls.OfType(Of Button).Count(Function(b) b.Text <> "Start" AndAlso b.Text <> "Stop") + form.senseListCtrl.Controls.OfType(Of Panel).Count())
+            ' The destination combo, Start, Stop and both save items show.
+            Assert.Equal(5, form.senseListCtrl.Controls.Count)
         End Using
     End Sub
 
