@@ -112,6 +112,7 @@ Namespace StedySoft.SenseSDK
                     If listItem.View IsNot Nothing Then
                         listItem.View.SetBounds(0, y + AutoScrollPosition.Y, w, listItem.Height)
                         Controls.Add(listItem.View)
+                        listItem.View.PerformLayout()
                     End If
                     y += listItem.Height
                 End If
