@@ -292,7 +292,7 @@ Public Class DBConn
 
     ' Updaten der zugehörigen Datenbanktabelle mit einem geänderten DataSet, alle Zeilen 
     ' müssen aus der Datenbank mit der gleichen SQL-Query wie hier geholt worden sein. 
-    Public Sub UpdateData(ByVal NewDataSet As DataSet, ByVal Tabelle As String, ByVal AdapterSql As System.Data.SQLite.SQLiteDataAdapter)
+    Public Function UpdateData(ByVal NewDataSet As DataSet, ByVal Tabelle As String, ByVal AdapterSql As System.Data.SQLite.SQLiteDataAdapter) As Boolean
         ' Command-Builder um die korrekten SQL-INSERT Befehle zu erstellen
         Dim builder As New System.Data.SQLite.SQLiteCommandBuilder(AdapterSql)
         ' The builder is bound to AdapterSql. It derives the INSERT, UPDATE and DELETE commands
@@ -309,10 +309,13 @@ Public Class DBConn
                 ' disposes the uncommitted transaction, which rolls back every row written so far.
                 trans.Commit()
             End Using
+            Return True
         Catch ex As Exception
+            ' The error is shown and False tells the caller that nothing was saved.
             MessageBox.Show(ex.GetBaseException.Message)
+            Return False
         End Try
-    End Sub
+    End Function
 
     ' führt einen SQL-Befehl wie z.B. einen Insert oder Update Befehl aus und gibt die Anzahl 
     ' der incl. der vorherigen Befehle geänderten Zeilen zurück, zwecks Konsistenzprüfung
@@ -399,7 +402,8 @@ Public Class DBConn
 
         ' Daten abrufen
         If m_DBType = DBTypes.SqlCeServerFile Or m_DBType = DBTypes.SqlCeServerDB Then
-
+            ' SqlCE nicht unterstützt
+            Return Nothing
         ElseIf m_DBType = DBTypes.SQLiteDB Then
             ' herkömmliche Sqlite Datenbank
             ds = m_ConnSqlite.GetSchema("Columns", res)

@@ -237,7 +237,8 @@ Public Class frmMain
 
     Private Sub LoadSettings()
         ' Load Settings
-        Dim Value As String = Microsoft.Win32.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\Alrevo40", "UnitSpeed", "Knots")
+        ' GetValue returns Nothing while the key itself does not exist yet (first start).
+        Dim Value As String = If(Microsoft.Win32.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\Alrevo40", "UnitSpeed", "Knots"), "Knots")
         ' The name is matched case-insensitively and is written back at close as
         ' SpeedUnit.ToString. A value that is not an eSpeedUnit name makes Enum.Parse throw.
         SpeedUnit = System.Enum.Parse(GetType(eSpeedUnit), Value, True)
@@ -276,7 +277,8 @@ Public Class frmMain
         End If
 
         Dim strSqlQuery As String = "SELECT * FROM Place WHERE ID = " & ID.ToString()
-        LogDB.LoadData(strSqlQuery, "Place")
+        ' A failed read has shown its error and left DBTable from an earlier query.
+        If Not LogDB.LoadData(strSqlQuery, "Place") Then Exit Sub
         ' Exactly one row means the selected site exists and is edited in place. Otherwise a
         ' new row is created with the next ID.
         If LogDB.DBTable.Rows.Count = 1 Then 'Update
@@ -306,7 +308,8 @@ Public Class frmMain
 
         ' The table must be written back before LoadPlaceList, because LoadPlaceList replaces
         ' LogDB.DBTable with fresh queries.
-        LogDB.UpdateData(LogDB.DBDataSet, "Place", LogDB.DBDataAdapterSqlite)
+        ' A failed write has shown its error; the page stays open with what was entered.
+        If Not LogDB.UpdateData(LogDB.DBDataSet, "Place", LogDB.DBDataAdapterSqlite) Then Exit Sub
         senseListCtrl.ShowParent()
         ' The list is reloaded so a new or moved site shows up in both the update and
         ' destination combos.

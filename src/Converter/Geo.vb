@@ -70,9 +70,18 @@ Namespace Converter
             Dim strRet As String
             dblDeg = Truncate(Math.Abs(Coordinate))
             dblMin = Truncate((Math.Abs(Coordinate) - dblDeg) * 60)
-            dblSec = ((Math.Abs(Coordinate) - dblDeg) * 60 - dblMin) * 60
+            ' Seconds keep at most two decimals. Seconds that round to 60 carry into the minute,
+            ' and 60 minutes into the degree.
+            dblSec = Math.Round(((Math.Abs(Coordinate) - dblDeg) * 60 - dblMin) * 60, 2)
+            If dblSec = 60 Then
+                dblSec = 0
+                dblMin = dblMin + 1
+            End If
+            If dblMin = 60 Then
+                dblMin = 0
+                dblDeg = dblDeg + 1
+            End If
 
-            ' Seconds keep at most two decimals.
             strRet = dblDeg.ToString & "°" & dblMin.ToString & "'" & Format.CommaToPeriod(Math.Round(dblSec, 2)) & """"
 
             If CoordType = eCoordinateType.Latitude Then
@@ -110,13 +119,13 @@ Namespace Converter
                 Dim CoordinateType As String
                 Dim strRet As String = ""
 
-                ' Val reads only a period as decimal point and stops at the first other character,
-                ' so commas become periods first.
+                ' Val reads only a period as decimal point, whatever the culture, and stops at the
+                ' first other character, so commas become periods first.
                 Coordinate = Replace(Coordinate, ",", ".")
 
-                ' A bare number is taken as degrees.
-                If IsNumeric(Coordinate) Then
-                    dblGrad = CType(Coordinate, Double)
+                ' A bare number is taken as degrees, with a period as decimal point in any culture.
+                If Double.TryParse(Coordinate, Globalization.NumberStyles.Float, Globalization.CultureInfo.InvariantCulture, Nothing) Then
+                    dblGrad = Val(Coordinate)
                 End If
 
                 CharPositionGrad = InStr(1, Coordinate, "°")
@@ -132,6 +141,8 @@ Namespace Converter
                 End If
 
                 If CharPositionSec > 0 Then
+                    ' Without a minute marker the seconds follow the degree marker.
+                    If CharPositionMin = 0 Then CharPositionMin = CharPositionGrad
                     dblSec = Val(Mid(Coordinate, CharPositionMin + 1, CharPositionSec - CharPositionMin - 1))
                 End If
 
@@ -261,7 +272,7 @@ Namespace Converter
             If Not System.IO.File.Exists(strFileName) Then Return False
 
             objProcess.StartInfo.FileName = strFileName
-            objProcess.StartInfo.Arguments = String.Format("-URL ""?action=locn&a=@latlon:{0},{1}""", Lat, Lon)
+            objProcess.StartInfo.Arguments = String.Format("-URL ""?action=locn&a=@latlon:{0},{1}""", Format.CommaToPeriod(Lat), Format.CommaToPeriod(Lon))
             objProcess.Start()
             Return True
         End Function

@@ -255,19 +255,21 @@ Public Class File
 
     Public Shared Function Compress(ByVal srcFile As String, ByVal dstFile As String) As Boolean
         Try
-            Dim sourceFile As New FileStream(srcFile, FileMode.Open, FileAccess.Read, FileShare.Read)
-            Dim destinationFile As New FileStream(dstFile, FileMode.Create, FileAccess.Write, FileShare.None)
-            Dim reader As New BinaryReader(sourceFile, System.Text.Encoding.Default)
-            Dim writer As New GZipStream(destinationFile, CompressionMode.Compress)
-            ' The whole source is read into memory in one call. For a file longer than
-            ' Integer.MaxValue bytes, CInt throws and the function returns False.
-            writer.Write(reader.ReadBytes(CInt(sourceFile.Length)), 0, CInt(sourceFile.Length))
-            ' Closing the GZipStream writes the gzip footer and, without leaveOpen, also closes
-            ' destinationFile. It must therefore come before that close.
-            writer.Close()
-            sourceFile.Close()
-            destinationFile.Close()
-            Return True
+            ' Using closes both files also when reading or writing fails.
+            Using sourceFile As New FileStream(srcFile, FileMode.Open, FileAccess.Read, FileShare.Read),
+                  destinationFile As New FileStream(dstFile, FileMode.Create, FileAccess.Write, FileShare.None)
+                Dim reader As New BinaryReader(sourceFile, System.Text.Encoding.Default)
+                Dim writer As New GZipStream(destinationFile, CompressionMode.Compress)
+                ' The whole source is read into memory in one call. For a file longer than
+                ' Integer.MaxValue bytes, CInt throws and the function returns False.
+                writer.Write(reader.ReadBytes(CInt(sourceFile.Length)), 0, CInt(sourceFile.Length))
+                ' Closing the GZipStream writes the gzip footer and, without leaveOpen, also closes
+                ' destinationFile. It must therefore come before that close.
+                writer.Close()
+                sourceFile.Close()
+                destinationFile.Close()
+                Return True
+            End Using
         Catch ex As Exception
             Return False
         End Try

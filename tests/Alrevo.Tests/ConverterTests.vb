@@ -30,6 +30,10 @@ Public Class ConverterTests
         Assert.Equal("8°0'0""E", Geo.FormatWG84("8°x", Geo.eCoordinateType.Longitude))
         Assert.Equal("", Geo.FormatWG84("north", Geo.eCoordinateType.Longitude))
         Assert.Equal("", Geo.FormatWG84(Nothing, Geo.eCoordinateType.Latitude))
+        Thread.CurrentThread.CurrentCulture = New CultureInfo("de-DE")
+        Assert.Equal("12.5°0'0""N", Geo.FormatWG84("12,5", Geo.eCoordinateType.Latitude))
+        Thread.CurrentThread.CurrentCulture = New CultureInfo("fr-FR")
+        Assert.Equal("12.5°0'0""N", Geo.FormatWG84("12,5", Geo.eCoordinateType.Latitude))
     End Sub
 
     <Fact>

@@ -51,6 +51,17 @@ Public Class LogbookTests
             Click(form, "Comments")
             form.senseListCtrl.Controls(0).Controls.OfType(Of TextBox).Single().Text = "Strong current"
             form.mnuExit.PerformClick()
+            ' While another program holds the logbook, the save shows the error and the page
+            ' keeps what was entered.
+            Using holder As New System.Data.SQLite.SQLiteConnection("Data Source=" & logbook & ";")
+                holder.Open()
+                Dim lock As New System.Data.SQLite.SQLiteCommand("BEGIN EXCLUSIVE", holder)
+                lock.ExecuteNonQuery()
+                Assert.EndsWith("database is locked", MessageOf(Sub() Click(form, "Save")))
+                lock.CommandText = "ROLLBACK"
+                lock.ExecuteNonQuery()
+            End Using
+            Assert.Equal("Back", form.mnuExit.Text)
             Click(form, "Save")
 
             Dim row As DataRow = Rows(logbook).Rows(4)
