@@ -33,8 +33,8 @@ Public Class frmMain
 
     Public Delegate Sub DelgPositionReceived(ByVal Pos As GeoFramework.Position)
     Public Delegate Sub DelgAltitudeReceived(ByVal Altitude As GeoFramework.Distance)
-    Public Delegate Sub DelgSpeedReceived(ByVal Altitude As GeoFramework.Speed)
-    Public Delegate Sub DelgBearingReceived(ByVal Altitude As GeoFramework.Azimuth)
+    Public Delegate Sub DelgSpeedReceived(ByVal Vel As GeoFramework.Speed)
+    Public Delegate Sub DelgBearingReceived(ByVal Bearing As GeoFramework.Azimuth)
     Public Delegate Sub DelgStatusChanged(ByVal Message As String)
     Public Delegate Sub DelgShowMessageBox(ByVal Message As String)
 
@@ -377,17 +377,17 @@ Public Class frmMain
     End Sub
 
     Private Sub mnuUnitSpeed_Click(ByVal sender As Object, ByVal e As System.EventArgs)
-        Dim mnuMenu As MenuItem = sender
+        Dim mnuSelected As MenuItem = sender
         ' Unchecking every sibling gives radio-style checks. This only works because each unit
         ' group is its own submenu.
-        For Each mnuItem As MenuItem In mnuMenu.Parent.MenuItems
+        For Each mnuItem As MenuItem In mnuSelected.Parent.MenuItems
             mnuItem.Checked = False
         Next
-        mnuMenu.Checked = True
+        mnuSelected.Checked = True
 
         ' This matches on the captions set in the designer, so those texts must stay identical
         ' to these cases.
-        Select Case mnuMenu.Text
+        Select Case mnuSelected.Text
             Case "Knots"
                 SpeedUnit = eSpeedUnit.Knots
             Case "km/h"
@@ -403,13 +403,13 @@ Public Class frmMain
     End Sub
 
     Private Sub mnuUnitDist_Click(ByVal sender As Object, ByVal e As System.EventArgs)
-        Dim mnuMenu As MenuItem = sender
-        For Each mnuItem As MenuItem In mnuMenu.Parent.MenuItems
+        Dim mnuSelected As MenuItem = sender
+        For Each mnuItem As MenuItem In mnuSelected.Parent.MenuItems
             mnuItem.Checked = False
         Next
-        mnuMenu.Checked = True
+        mnuSelected.Checked = True
 
-        Select Case mnuMenu.Text
+        Select Case mnuSelected.Text
             Case "Metric"
                 DistImperial = False
             Case "Imperial"
@@ -525,7 +525,7 @@ Public Class frmMain
                 lbl.TimeTo = Time.Hours.ToString("00") & ":" & Time.Minutes.ToString("00")
                 lbl.ETA = Now.Add(Time).ToShortTimeString
             Else
-                lbl.TimeTo = CStr(Math.Round(Math.Floor(Time.TotalDays))) & ":" & Time.Hours.ToString("00") & ":" & Time.Minutes.ToString("00")
+                lbl.TimeTo = CStr(Math.Floor(Time.TotalDays)) & ":" & Time.Hours.ToString("00") & ":" & Time.Minutes.ToString("00")
                 ' Beyond 24 hours the full date and time are shown, because the arrival may
                 ' fall on another day.
                 lbl.ETA = Now.Add(Time).ToString
