@@ -22,7 +22,7 @@ Namespace Converter
                 Dim CharPositionGrad As Long
                 Dim CharPositionMin As Long
                 Dim CharPositionSec As Long
-                Dim CoordinateType As String
+                Dim Hemisphere As String
 
                 Dim dblRet As Double = 0
                 ' Both '.' and ',' become the current culture's separator, so Double.Parse accepts
@@ -37,11 +37,11 @@ Namespace Converter
                 dblGrad = Double.Parse(Mid(Coordinate, 1, CharPositionGrad - 1))
                 dblMin = Double.Parse(Mid(Coordinate, CharPositionGrad + 1, CharPositionMin - CharPositionGrad - 1))
                 dblSec = Double.Parse(Mid(Coordinate, CharPositionMin + 1, CharPositionSec - CharPositionMin - 1))
-                CoordinateType = Right(Coordinate, 1)
+                Hemisphere = Right(Coordinate, 1)
 
                 dblRet = dblGrad + dblMin / 60 + dblSec / 3600
 
-                Select Case CoordinateType
+                Select Case Hemisphere
                     Case "N"
                         WG84ToDouble = dblRet
                     Case "S"
@@ -82,7 +82,7 @@ Namespace Converter
                 dblDeg = dblDeg + 1
             End If
 
-            strRet = dblDeg.ToString & "°" & dblMin.ToString & "'" & Format.CommaToPeriod(Math.Round(dblSec, 2)) & """"
+            strRet = dblDeg.ToString & "°" & dblMin.ToString & "'" & Format.CommaToPeriod(dblSec) & """"
 
             If CoordType = eCoordinateType.Latitude Then
                 ' Zero has sign 0, so it gets N or E.
@@ -116,7 +116,7 @@ Namespace Converter
                 Dim CharPositionGrad As Long
                 Dim CharPositionMin As Long
                 Dim CharPositionSec As Long
-                Dim CoordinateType As String
+                Dim Hemisphere As String
                 Dim strRet As String = ""
 
                 ' Val reads only a period as decimal point, whatever the culture, and stops at the
@@ -146,21 +146,21 @@ Namespace Converter
                     dblSec = Val(Mid(Coordinate, CharPositionMin + 1, CharPositionSec - CharPositionMin - 1))
                 End If
 
-                CoordinateType = UCase(Right(Coordinate, 1))
+                Hemisphere = UCase(Right(Coordinate, 1))
                 If CoordType = eCoordinateType.Latitude Then
-                    Select Case CoordinateType
+                    Select Case Hemisphere
                         Case "N"
                         Case "S"
                         Case Else
-                            CoordinateType = "N"
+                            Hemisphere = "N"
                     End Select
                 End If
                 If CoordType = eCoordinateType.Longitude Then
-                    Select Case CoordinateType
+                    Select Case Hemisphere
                         Case "E"
                         Case "W"
                         Case Else
-                            CoordinateType = "E"
+                            Hemisphere = "E"
                     End Select
                 End If
 
@@ -170,7 +170,7 @@ Namespace Converter
                 Else
                     ' Concatenation follows the current culture and may produce a decimal comma,
                     ' which is turned back into a period.
-                    strRet = dblGrad & "°" & dblMin & "'" & dblSec & """" & CoordinateType
+                    strRet = dblGrad & "°" & dblMin & "'" & dblSec & """" & Hemisphere
                     strRet = Replace(strRet, ",", ".")
                 End If
 
