@@ -11,22 +11,22 @@ Public Class Format
         If IsDBNull(value) Then Return True
 
         If TypeOf (value) Is Integer? Then
-            Dim ix As Integer? = CType(CType(value, Object), Integer?)
+            Dim ix As Integer? = CType(value, Integer?)
             Return Not ix.HasValue
         End If
 
         If TypeOf (value) Is Long? Then
-            Dim ix As Long? = CType(CType(value, Object), Long?)
+            Dim ix As Long? = CType(value, Long?)
             Return Not ix.HasValue
         End If
 
         If TypeOf (value) Is Double? Then
-            Dim ix As Double? = CType(CType(value, Object), Double?)
+            Dim ix As Double? = CType(value, Double?)
             Return Not ix.HasValue
         End If
 
         If TypeOf (value) Is Single? Then
-            Dim ix As Single? = CType(CType(value, Object), Single?)
+            Dim ix As Single? = CType(value, Single?)
             Return Not ix.HasValue
         End If
 
@@ -240,7 +240,7 @@ Public Class Format
         ' read as 3.5. A value with a thousands separator, such as "1,234.5", ends up with two
         ' separators, fails IsNumeric and returns ErrorValue.
         Dim NewValue As String = Value.ToString.Replace(",", nmfo.NumberDecimalSeparator)
-        NewValue = NewValue.ToString.Replace(".", nmfo.NumberDecimalSeparator)
+        NewValue = NewValue.Replace(".", nmfo.NumberDecimalSeparator)
         If IsNumeric(NewValue) Then
             ' The string is converted to Double implicitly, using the current culture.
             Return NewValue
@@ -250,15 +250,13 @@ Public Class Format
     End Function
     Public Shared Function CommaToPeriod(ByVal Value As Double) As String
         Dim nmfo As Globalization.NumberFormatInfo = Globalization.NumberFormatInfo.CurrentInfo
-        ' Purpose: replace all different separators with the actuall numeric separator of the culture setting
-        Dim NewValue As String = Value.ToString.Replace(nmfo.NumberDecimalSeparator, ".")
-        Return NewValue
+        ' Purpose: replace the numeric separator of the culture setting with a period
+        Return Value.ToString.Replace(nmfo.NumberDecimalSeparator, ".")
     End Function
     Public Shared Function CommaToPeriod(ByVal Value As String) As String
         Dim nmfo As Globalization.NumberFormatInfo = Globalization.NumberFormatInfo.CurrentInfo
-        ' Purpose: replace all different separators with the actuall numeric separator of the culture setting
-        Dim NewValue As String = CStr(Value).Replace(nmfo.NumberDecimalSeparator, ".")
-        Return NewValue
+        ' Purpose: replace the numeric separator of the culture setting with a period
+        Return Value.Replace(nmfo.NumberDecimalSeparator, ".")
     End Function
 
     ''' <summary>Sets the textstr to a clear Name representation</summary>
@@ -281,7 +279,6 @@ Public Class Format
     Public Shared Function CombineDateTime(ByVal Divedate As DateTime, ByVal Entrytime As Object) As DateTime
         ' Purpose: add a time to the divedate.
         If IsNull(Entrytime) Or Not IsDate(Entrytime) Then Return Divedate
-        Dim timestr As String = CDate(Entrytime).ToString("HH:mm")
         ' The time of day is added to Divedate as given, so any time already in Divedate adds to
         ' it. The seconds of Entrytime are dropped.
         Return Divedate.Add(TimeSpan.Parse(CDate(Entrytime).ToString("HH:mm")))
