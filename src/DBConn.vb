@@ -257,7 +257,6 @@ Public Class DBConn
     ' liest Daten aus einer bestimmten Tabelle über einen bestimmten SQL-Select-Befehl und
     ' speichert die Daten in die Propertys m_DataAdapter, DBDataSet und DBDataView einer Instanz
     Public Function LoadData(ByVal SQLstr As String, ByVal Tabelle As String) As Boolean
-        Dim TName As String = Tabelle
         ' The old view and data set are discarded before the Try. After a failed load, DBDataSet
         ' is an empty set and DBDataView is Nothing.
         m_DBDataView = Nothing
@@ -274,11 +273,11 @@ Public Class DBConn
                     ' SQLiteCommandBuilder needs it in UpdateData to generate UPDATE and DELETE
                     ' commands.
                     m_DataAdapterSqlite.MissingSchemaAction = MissingSchemaAction.AddWithKey
-                    ' Fill names the resulting table TName, so the view and the table must be
+                    ' Fill names the resulting table Tabelle, so the view and the table must be
                     ' looked up by the same name.
-                    m_DataAdapterSqlite.Fill(m_DBDataSet, TName)
-                    m_DBDataView = New DataView(m_DBDataSet.Tables.Item(TName))
-                    m_DBTable = m_DBDataSet.Tables.Item(TName)
+                    m_DataAdapterSqlite.Fill(m_DBDataSet, Tabelle)
+                    m_DBDataView = New DataView(m_DBDataSet.Tables.Item(Tabelle))
+                    m_DBTable = m_DBDataSet.Tables.Item(Tabelle)
                 End If
             End If
             ' True is also returned when the connection is not open. In that case no table is
@@ -423,7 +422,7 @@ Public Class DBConn
 
     ' Gibt den nächsten fortlaufenden Wert einer AutoInc-Spalte zurück
     Public Function GetNextAutoInc(ByVal FieldName As String, ByVal TableName As String) As Long
-        ' MAX-Wertq aus DB
+        ' MAX-Wert aus DB
         Dim qry As String = "SELECT MAX(" & FieldName & ") FROM " & TableName
         ' FieldName and TableName are inserted into the SQL unquoted, so names with spaces must
         ' bring their own brackets. When the connection is closed, 0 is returned.
@@ -434,8 +433,7 @@ Public Class DBConn
                 Try
                     ' On an empty table MAX returns NULL. CLng on DBNull throws, and the Catch
                     ' returns 1 as the first value. For example, a MAX of 41 gives 42.
-                    Dim x As Long = CLng(m_CommandSqlite.ExecuteScalar())
-                    Return x + 1
+                    Return CLng(m_CommandSqlite.ExecuteScalar()) + 1
                 Catch
                     Return 1
                 End Try
