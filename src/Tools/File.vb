@@ -96,7 +96,7 @@ Public Class File
         mPath = New String(" "c, 200) 'low-level functions deal with ASCII data, they are not Unicode aware, therefore Unicode.ToString no worky
         ' The ANSI function writes into the space-filled buffer, and its return value is ignored.
         ' StripTerminator cuts the padding after the written path.
-        GetWindowsDirectory(mPath, 200)
+        GetWindowsDirectory(mPath, mPath.Length)
         If LongPath Then
             ' A trailing backslash is always removed, so a root "\" comes back as an empty string.
             Return RemoveBackSlash(GetLongPath(StripTerminator(mPath)))
@@ -109,7 +109,7 @@ Public Class File
     Public Shared Function GetSystemFolder(Optional ByVal LongPath As Boolean = False) As String
         Dim mPath As String
         mPath = New String(" "c, 200)
-        GetSystemDirectory(mPath, 200)
+        GetSystemDirectory(mPath, mPath.Length)
         If LongPath Then
             Return RemoveBackSlash(GetLongPath(StripTerminator(mPath)))
         Else
@@ -146,14 +146,12 @@ Public Class File
 
     ' kurzen Path in Langen umwandeln
     Private Shared Function GetLongPath(ByVal sShortFilename As String) As String
-        Dim lngRetVal As Integer
-        Dim sLongFilename, sTemp As String
+        Dim sLongFilename As String
         sLongFilename = New String(" "c, 1024)
-        ' The buffer length is passed as the capacity. The count in lngRetVal is not used, so the
+        ' The buffer length is passed as the capacity. The returned count is not used, so the
         ' path is read from the buffer up to the first NUL.
-        lngRetVal = GetLongPathName(sShortFilename, sLongFilename, sLongFilename.Length)
-        sTemp = StripTerminator(sLongFilename)
-        Return sTemp
+        GetLongPathName(sShortFilename, sLongFilename, sLongFilename.Length)
+        Return StripTerminator(sLongFilename)
     End Function
 
     ' Backslash ans Ende des Path falls nicht vorhanden anfügen
@@ -221,12 +219,12 @@ Public Class File
             ' leaveOpen True keeps sourceFile open after the GZipStream closes. The Finally block
             ' therefore closes each stream itself, starting with the GZipStream.
             CompStream = New GZipStream(sourceFile, CompressionMode.Decompress, True)
-            BytesRead = CompStream.Read(ByteBuffer, 0, 4096)
+            BytesRead = CompStream.Read(ByteBuffer, 0, ByteBuffer.Length)
 
             ' Read returns 0 only at the end of the decompressed data.
             Do Until BytesRead = 0
                 destinationFile.Write(ByteBuffer, 0, BytesRead)
-                BytesRead = CompStream.Read(ByteBuffer, 0, 4096)
+                BytesRead = CompStream.Read(ByteBuffer, 0, ByteBuffer.Length)
             Loop
 
             Return True
